@@ -296,11 +296,12 @@ Module Module_OPT1
                             If rowx("Customer_VAT_Number").ToString.Trim <> "" Then
                                 Try
                                     ' If no customer has this NIP, Item throws and a customer is
-                                    ' created with the email and shipping country from the row.
+                                    ' created with the email and shipping country from the row, or
+                                    ' !NIEOKREŚLONY! is used when that option is chosen on Form1.
                                     vKontrahent = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nip='" & IIf(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(rowx("Customer_VAT_Number"), "").ToString.Trim = "", "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(rowx("Customer_VAT_Number"), "")).ToString.Replace(" ", "").Replace("-", "").Trim.Replace("'", "''") & "'")
                                 Catch ex As Exception
 
-                                    vKontrahent = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Dodaj_KNT_dla_VAT(JK_OPT_Login, JK_OPT_Sesja, False, v_czy_osoba_fizyczna, v_Adres, v_Nip, v_Nip, v_Nazwa, v_KodPocztowy, v_Miasto, v_Ulica, "", rowx("Customer_Email") & "", rowx("Shipping_Address_Country") & "", "Polska")
+                                    vKontrahent = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Dodaj_KNT_dla_VAT(JK_OPT_Login, JK_OPT_Sesja, Form1.RadioButton_Nieokreslony.Checked, v_czy_osoba_fizyczna, v_Adres, v_Nip, v_Nip, v_Nazwa, v_KodPocztowy, v_Miasto, v_Ulica, "", rowx("Customer_Email") & "", rowx("Shipping_Address_Country") & "", "Polska")
                                 End Try
                             Else
 
@@ -312,6 +313,7 @@ Module Module_OPT1
 
                             End If
 
+                            JK_VAT.Podmiot = vKontrahent
                             JK_VAT.PodmiotTyp = vKontrahent.PodmiotTyp
                             JK_VAT.NipE = vKontrahent.NipE
                             JK_VAT.Dokument = rowx("Invoice_Number")
