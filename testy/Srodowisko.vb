@@ -18,7 +18,10 @@ Public Module Srodowisko
             l.Stop()
             Serwer = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Repo, "stubs/SqlServer/bin/Debug/net48/SqlServer.exe") & """ " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Serwer.StandardOutput.ReadLine()
-            AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() Serwer.Kill()
+            AddHandler AppDomain.CurrentDomain.ProcessExit, Sub()
+                                                                Serwer.Kill()
+                                                                Directory.Delete(Katalog, True)
+                                                            End Sub
             Serwer_Adres = "127.0.0.1," & port
             JK_Rejestry.Rejestr_Zapisz("Serwer", Serwer_Adres, True)
             JK_Rejestry.Rejestr_Zapisz("Baza", "CDN_Firma_Demo", True)
