@@ -73,9 +73,4 @@ Public Module Srodowisko
         Plik_CSV = Path.Combine(Katalog, _Nazwa)
         File.WriteAllLines(Plik_CSV, {naglowek}.Concat(_Wiersze))
     End Function
-
-    Public Function Dane() As DataSet
-        Dane = New DataSet
-        Dane.ReadXml(Environment.GetEnvironmentVariable("JK_DANE"))
-    End Function
 End Module

@@ -1,4 +1,5 @@
 Imports Falcon = JK_ImportVAT_Falcon.Module_OPT1
+Imports Dane = CDNBase.Dane_Firmy
 
 Public Class Testy_Programu
 
@@ -75,9 +76,9 @@ Public Class Testy_Programu
     <Fact>
     Public Sub Import_Zapisuje_Faktury_W_Rejestrze_Sprzedazy()
         Plik_Falcon_Wczytany_Z_Kwotami_Po_Polsku()
-        Dim przed As Integer = Dane.Tables("VatNag").Rows.Count
+        Dim przed As Integer = Dane.Wczytaj.Tables("VatNag").Rows.Count
         Okno().Button_Zapisz.PerformClick()
-        Dim d As DataSet = Dane()
+        Dim d As DataSet = Dane.Wczytaj()
         Assert.Equal(przed + 5, d.Tables("VatNag").Rows.Count)
         Assert.False(Okno().Button_Zapisz.Enabled)
 
@@ -99,7 +100,7 @@ Public Class Testy_Programu
 
         ' Ten sam plik drugi raz: duplikaty zgłoszone, nic nie zapisane.
         Falcon.Zapisz_PLIK_Falcon()
-        Assert.Equal(przed + 5, Dane.Tables("VatNag").Rows.Count)
+        Assert.Equal(przed + 5, Dane.Wczytaj.Tables("VatNag").Rows.Count)
         Assert.Contains("duplikacja z dokumentem(ami)(VanID): " & fv("VaN_VaNID"), RTB_Status.Text)
     End Sub
 
@@ -114,7 +115,7 @@ Public Class Testy_Programu
             Okno().RadioButton1.Checked = True
             Falcon._Atr_FPL_ID = 2
         End Try
-        Dim d As DataSet = Dane()
+        Dim d As DataSet = Dane.Wczytaj()
         Dim fv As DataRow = Wiersz_VAT(d, "FV/2026/101")
         Assert.Equal("!NIEOKREŚLONY!", fv("VaN_KntNazwa"))
         Assert.Empty(d.Tables("Kontrahenci").Select("Knt_Nip = '7770000001'"))
@@ -125,7 +126,7 @@ Public Class Testy_Programu
     Public Sub Logowanie_Do_Firmy_Spoza_Listy_Nic_Nie_Zapisuje()
         Dim combo As ComboBox = Okno().ComboBox_Bazy_Wielofirmowosc
         Wczytaj(Plik_CSV("obca.csv", "FV/2026/201,3001,paid,2026-12-01,,PLN,10.00,2.30,0.00,karta,,5250001009,Anna Nowak"))
-        Dim przed As Integer = Dane.Tables("VatNag").Rows.Count
+        Dim przed As Integer = Dane.Wczytaj.Tables("VatNag").Rows.Count
         Dim komunikat As String = ""
         combo.SelectedIndex = combo.Items.Add("Obca firma;CDN_Obca")
         Try
@@ -138,7 +139,7 @@ Public Class Testy_Programu
             combo.SelectedIndex = 0
         End Try
         Assert.Contains("Obca firma", komunikat)
-        Assert.Equal(przed, Dane.Tables("VatNag").Rows.Count)
+        Assert.Equal(przed, Dane.Wczytaj.Tables("VatNag").Rows.Count)
         Assert.True(Okno().Button_Zapisz.Enabled)
     End Sub
 End Class
