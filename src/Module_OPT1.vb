@@ -39,8 +39,9 @@ Module Module_OPT1
     End Sub
 
     ''' <summary>
-    ''' Each element of tbl_Faktury is an ArrayList by position: 0 is the tax id, 5 the document
-    ''' number, 6 the date, and net/VAT pairs sit at 7-8, 9-10 and 11-12.
+    ''' Each element of tbl_Faktury is an ArrayList by position: 0 is the tax id, 1 the name, 5 the
+    ''' document number, 6 the date, net/VAT pairs sit at 7-8, 9-10 and 11-12, and the address is
+    ''' 18-19, with the postal code at 20 and the city at 21.
     ''' </summary>
     Public Sub Dodaj_Vat()
         If tbl_Faktury.Count > 0 Then
@@ -64,11 +65,11 @@ Module Module_OPT1
                     ' CSV files are booked as companies, and any other file type as natural
                     ' persons.
                     Dim v_czy_osoba_fizyczna As Boolean = Form1.pom_TYP_PLIKU <> "CSV"
-                    Dim v_Adres As String = ((el("address1") & "").ToString.Trim & " " & (el("address2") & "").ToString.Trim).Trim
+                    Dim v_Adres As String = ((el(18) & "").ToString.Trim & " " & (el(19) & "").ToString.Trim).Trim
                     ' Spaces and dashes are removed, so "123-456 78 90" becomes "1234567890". The
                     ' same form is used for the lookup below.
                     Dim v_Nip As String = el(0).ToString.Replace(" ", "").Replace("-", "").Trim
-                    Dim v_Nazwa As String = IIf((el("biz_name") & "").ToString.Trim = "", (el("firstname") & "").ToString & " " & (el("lastname") & "").ToString, (el("biz_name") & "").ToString)
+                    Dim v_Nazwa As String = (el(1) & "").ToString.Trim
                     Dim v_KodPocztowy As String = (el(20) & "").ToString
                     Dim v_Miasto As String = (el(21) & "").ToString
                     Dim v_Ulica As String = (el(18) & "").ToString
@@ -132,7 +133,7 @@ Module Module_OPT1
 
                     End Try
 
-                    If el.Count > 9 And el.Count <= 11 Then
+                    If el.Count > 9 Then
                         Try
                             If CDbl(el(9).ToString.Replace(".", ",")) <> 0 Then
                                 JK_ELEM = JK_VAT.Elementy.AddNew

@@ -123,6 +123,24 @@ Public Class Testy_Programu
     End Sub
 
     <Fact>
+    Public Sub Dodaj_Vat_Zapisuje_Kontrahenta_I_Wszystkie_Pary_Kwot()
+        Dim el As New ArrayList From {"777-000-00-02", "Delta Sp. z o.o.", "", "", "", "FV/2026/301", "2026-12-02", "100.00", "23.00", "50.00", "4.00"}
+        el.AddRange({"", "", "", "", "", "", "", "ul. Nowa 5", "lok. 2", "00-950", "Warszawa"})
+        Falcon.tbl_Faktury.Add(el)
+        Try
+            Assert.True(JK_CDN_LogowanieAutomatyczne("KB;KP", Okno().ComboBox_Bazy_Wielofirmowosc))
+            Falcon.Dodaj_Vat()
+        Finally
+            Falcon.tbl_Faktury.Clear()
+        End Try
+        Dim d As DataSet = Dane.Wczytaj()
+        Dim fv As DataRow = Wiersz_VAT(d, "FV/2026/301")
+        Assert.Equal({100.0, 50.0}, d.Tables("VatTab").Select("VaT_VaNID = " & fv("VaN_VaNID"), "VaT_Netto DESC").Select(Function(e) e("VaT_Netto")))
+        Dim knt As DataRow = d.Tables("Kontrahenci").Select("Knt_Nip = '7770000002'").Single
+        Assert.Equal({"Delta Sp. z o.o.", "ul. Nowa 5 lok. 2"}, {knt("Knt_Nazwa1"), knt("Knt_Adres")})
+    End Sub
+
+    <Fact>
     Public Sub Logowanie_Do_Firmy_Spoza_Listy_Nic_Nie_Zapisuje()
         Dim combo As ComboBox = Okno().ComboBox_Bazy_Wielofirmowosc
         Wczytaj(Plik_CSV("obca.csv", "FV/2026/201,3001,paid,2026-12-01,,PLN,10.00,2.30,0.00,karta,,5250001009,Anna Nowak"))
