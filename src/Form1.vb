@@ -136,6 +136,7 @@ Public Class Form1
                 Dim filestreamWrite As New StreamWriter(pom_plik)
                 Dim aLine As String = ""
                 Dim tytuly As String = ""
+                Dim blad_odczytu As Exception = Nothing
                 Do
                     Try
                         aLine = filestream.ReadLine()
@@ -154,6 +155,7 @@ Public Class Form1
                         My.Application.DoEvents()
 
                     Catch ex As Exception
+                        blad_odczytu = ex
                         Exit Do
                     End Try
 
@@ -162,6 +164,9 @@ Public Class Form1
                 filestream = Nothing
                 filestreamWrite.Close()
                 filestreamWrite = Nothing
+                ' A read error ends the copy and is reported by the outer Catch, so a partial file
+                ' is never loaded.
+                If Not IsNothing(blad_odczytu) Then Throw blad_odczytu
 
                 ' The driver reads schema.ini from the CSV's folder. FileMode.Create overwrites
                 ' any existing one there, and the section name must equal the copied file
