@@ -223,7 +223,7 @@ Module Module_OPT1
     '**************************************************
 
 
-    Public Sub Dodaj_Vat_Falcon(ByVal licznik As Integer)
+    Public Sub Dodaj_Vat_Falcon(ByRef licznik As Integer)
 
         ' With grouping on, only rows whose Customer_VAT_Number is not null get their own entry
         ' here, and the null rows go to Dodaj_VatPA_Falcon. A blank but non-null number still
