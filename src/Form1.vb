@@ -73,7 +73,7 @@ Public Class Form1
         Zapisz_PLIK_Falcon()
     End Sub
 
-    Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox_Bazy_Wielofirmowosc.SelectedIndexChanged
+    Private Sub ComboBox_Bazy_Wielofirmowosc_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox_Bazy_Wielofirmowosc.SelectedIndexChanged
 
         If _Licencja_WersjaNr > 1 Then
             ' An entry has the form "x;database". Only the part after the first ';' is used, and
@@ -206,11 +206,11 @@ Public Class Form1
                 Dim pom_SELECT As String = "SELECT " & IIf(_Czy_Wersja_Demo, " TOP  10 ", "") & " * FROM [" & ("New_" + OpenFileDialog1.SafeFileName) & "] where Invoice_Number <> ''"
                 Dim ConnectionOleDb As New OleDb.OleDbConnection(pom_Connection_String)
                 ConnectionOleDb.Open()
-                Dim omd As New OleDb.OleDbCommand(pom_SELECT, ConnectionOleDb)
-                Dim oleDbDataAdapter5 As New OleDb.OleDbDataAdapter(omd)
-                oleDbDataAdapter5.Fill(_DataTable)
-                oleDbDataAdapter5.Dispose()
-                omd.Dispose()
+                Dim CommandOleDb As New OleDb.OleDbCommand(pom_SELECT, ConnectionOleDb)
+                Dim AdapterOleDb As New OleDb.OleDbDataAdapter(CommandOleDb)
+                AdapterOleDb.Fill(_DataTable)
+                AdapterOleDb.Dispose()
+                CommandOleDb.Dispose()
                 ConnectionOleDb.Close()
                 ConnectionOleDb.Dispose()
                 Try
