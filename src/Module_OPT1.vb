@@ -237,9 +237,9 @@ Module Module_OPT1
                 tbl = _DataTable.Select
 
             End If
-            Dim licznik_doknumentow As Integer = tbl.Length
-            JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis(IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo, "#C", "") & "Liczba dokumentów do przeniesienia: " & licznik_doknumentow & IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo, " - wersja DEMO przenosi max 10 dokumentów.", ""), False)
-            JK_Bibliotekax_4.Module_Form_StatusTree.Form_StatusTree_Opis_AddNew(JK_TreeView._TN_Status.Bledy, "Liczba dokumentów do przeniesienia: " & licznik_doknumentow & " - wersja DEMO przenosi max 10 dokumentów.", JK_TreeView._TN_Poziom.Wszystko, -1, JK_Funkcje_Graficzne._TN_Image.opis, False, JK_Funkcje_Graficzne._Tlo.Brak, JK_TreeView._TN_Poziom.Wszystko)
+            Dim licznik_dokumentow As Integer = tbl.Length
+            JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis(IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo, "#C", "") & "Liczba dokumentów do przeniesienia: " & licznik_dokumentow & IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo, " - wersja DEMO przenosi max 10 dokumentów.", ""), False)
+            JK_Bibliotekax_4.Module_Form_StatusTree.Form_StatusTree_Opis_AddNew(JK_TreeView._TN_Status.Bledy, "Liczba dokumentów do przeniesienia: " & licznik_dokumentow & " - wersja DEMO przenosi max 10 dokumentów.", JK_TreeView._TN_Poziom.Wszystko, -1, JK_Funkcje_Graficzne._TN_Image.opis, False, JK_Funkcje_Graficzne._Tlo.Brak, JK_TreeView._TN_Poziom.Wszystko)
 
             For Each rowx As Data.DataRow In tbl
                 licznik += 1
@@ -251,11 +251,11 @@ Module Module_OPT1
                             Form1.TSL_Status.TextAlign = ContentAlignment.MiddleLeft
                             Form1.TSL_Status.Font = New Font(Form1.TSL_Status.Font.SystemFontName, 8, FontStyle.Regular)
                             ' If both name and company are blank, the log shows "Paragon".
-                            JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("(" & licznik & " z " & licznik_doknumentow & " ) Generuję zapisy VAT dla kontrahenta: " & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim, False)
-                            JK_Bibliotekax_4.Module_Form_StatusTree.Form_StatusTree_Opis_AddNew(JK_TreeView._TN_Status.Informacje, "(" & licznik & " z " & licznik_doknumentow & " ) Generuję zapisy VAT dla kontrahenta: " & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim, JK_TreeView._TN_Poziom.Wszystko, -1, JK_Funkcje_Graficzne._TN_Image.informacja, False, JK_Funkcje_Graficzne._Tlo.Brak, JK_TreeView._TN_Poziom.Wszystko)
+                            JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("(" & licznik & " z " & licznik_dokumentow & " ) Generuję zapisy VAT dla kontrahenta: " & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim, False)
+                            JK_Bibliotekax_4.Module_Form_StatusTree.Form_StatusTree_Opis_AddNew(JK_TreeView._TN_Status.Informacje, "(" & licznik & " z " & licznik_dokumentow & " ) Generuję zapisy VAT dla kontrahenta: " & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim, JK_TreeView._TN_Poziom.Wszystko, -1, JK_Funkcje_Graficzne._TN_Image.informacja, False, JK_Funkcje_Graficzne._Tlo.Brak, JK_TreeView._TN_Poziom.Wszystko)
 
 
-                            Form1.TSL_Status.Text = "(" & licznik & " z " & licznik_doknumentow & " ) Generuję zapisy VAT dla kontrahenta: " & vbCrLf & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim
+                            Form1.TSL_Status.Text = "(" & licznik & " z " & licznik_dokumentow & " ) Generuję zapisy VAT dla kontrahenta: " & vbCrLf & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim
                             System.Windows.Forms.Application.DoEvents()
                             'Logowanie........
                             JK_OPT_Sesja = JK_OPT_Login.CreateSession
@@ -283,11 +283,11 @@ Module Module_OPT1
                                 JK_Bibliotekax_4.Module_JK_Funkcje.oo()
                             End Try
 
-                            Dim v_Atr_FPL_ID As CDNRVAT.AtrybutVATClass
+                            Dim v_Atr_FPL As CDNRVAT.AtrybutVATClass
                             Try
-                                v_Atr_FPL_ID = JK_VAT.Atrybuty.AddNew
-                                v_Atr_FPL_ID.DeAID = _Atr_FPL_ID
-                                v_Atr_FPL_ID.WartoscTxt = rowx("Payment_Method").ToString
+                                v_Atr_FPL = JK_VAT.Atrybuty.AddNew
+                                v_Atr_FPL.DeAID = _Atr_FPL_ID
+                                v_Atr_FPL.WartoscTxt = rowx("Payment_Method").ToString
                             Catch exAtr As Exception
                                 JK_Bibliotekax_4.Module_JK_Funkcje.oo()
                             End Try
@@ -333,9 +333,9 @@ Module Module_OPT1
                             JK_VAT.FormaPlatnosci = JK_OPT_Sesja.CreateObject("CDN.FormyPlatnosci").Item("FPl_Nazwa='przelew'")
                             ' The symbol is uppercased before lookup. An unknown currency makes
                             ' Item throw, and the whole document fails in the catch.
-                            Dim Waluty As CDNHeal.Waluta = JK_OPT_Sesja.CreateObject("CDN.Waluty").Item("WNa_Symbol='" & (rowx("Currency") & "").Trim.ToUpper.Replace("'", "''") & "'")
-                            JK_VAT.Waluta = Waluty
-                            JK_VAT.WalutaDoVAT = Waluty
+                            Dim v_Waluta As CDNHeal.Waluta = JK_OPT_Sesja.CreateObject("CDN.Waluty").Item("WNa_Symbol='" & (rowx("Currency") & "").Trim.ToUpper.Replace("'", "''") & "'")
+                            JK_VAT.Waluta = v_Waluta
+                            JK_VAT.WalutaDoVAT = v_Waluta
                             '----------------------------------------------------------------------------------------------------------------------------------------------------
                             'Przelicz wszystkie kwoty po zmianie walut
                             JK_VAT.PrzeliczPoZmianieWaluty("Waluta")
@@ -388,11 +388,11 @@ Module Module_OPT1
                         End Try
                     End If
                 Else
-                    JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#N(" & licznik & " z " & licznik_doknumentow & " ) Pomijam zapisy VAT (" & rowx("Invoice_Number") & ") dla kontrahenta: " & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim)
-                    JK_Bibliotekax_4.Module_Form_StatusTree.Form_StatusTree_Opis_AddNew(JK_TreeView._TN_Status.Informacje, "#N(" & licznik & " z " & licznik_doknumentow & " ) Pomijam zapisy VAT (" & rowx("Invoice_Number") & ") dla kontrahenta: " & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim, JK_TreeView._TN_Poziom.Wszystko, -1, JK_Funkcje_Graficzne._TN_Image.informacja, False, JK_Funkcje_Graficzne._Tlo.Brak, JK_TreeView._TN_Poziom.Wszystko)
+                    JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#N(" & licznik & " z " & licznik_dokumentow & " ) Pomijam zapisy VAT (" & rowx("Invoice_Number") & ") dla kontrahenta: " & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim)
+                    JK_Bibliotekax_4.Module_Form_StatusTree.Form_StatusTree_Opis_AddNew(JK_TreeView._TN_Status.Informacje, "#N(" & licznik & " z " & licznik_dokumentow & " ) Pomijam zapisy VAT (" & rowx("Invoice_Number") & ") dla kontrahenta: " & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim, JK_TreeView._TN_Poziom.Wszystko, -1, JK_Funkcje_Graficzne._TN_Image.informacja, False, JK_Funkcje_Graficzne._Tlo.Brak, JK_TreeView._TN_Poziom.Wszystko)
 
 
-                    Form1.TSL_Status.Text = "(" & licznik & " z " & licznik_doknumentow & " ) Pomijam zapisy VAT (" & rowx("Invoice_Number") & ") dla kontrahenta: " & vbCrLf & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim
+                    Form1.TSL_Status.Text = "(" & licznik & " z " & licznik_dokumentow & " ) Pomijam zapisy VAT (" & rowx("Invoice_Number") & ") dla kontrahenta: " & vbCrLf & IIf((rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim = "", "Paragon", rowx("Billing_Address_Name") & " " & rowx("Billing_Address_Company")).ToString.Trim
 
 
                 End If
@@ -419,8 +419,8 @@ Module Module_OPT1
     Public Sub Dodaj_VatPA_Falcon(ByRef licznik As Integer)
 
         If _DataTable.Rows.Count > 0 Then
-            Dim licznik_doknumentov_aktualny As Integer = _DataTable.Rows.Count
-            JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis(IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo, "#C", "") & "Liczba dokumentów do przeniesienia: " & licznik_doknumentov_aktualny & IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo, " - wersja DEMO przenosi max 10 dokumentów.", ""), False)
+            Dim licznik_dokumentow_aktualny As Integer = _DataTable.Rows.Count
+            JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis(IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo, "#C", "") & "Liczba dokumentów do przeniesienia: " & licznik_dokumentow_aktualny & IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo, " - wersja DEMO przenosi max 10 dokumentów.", ""), False)
 
             Dim tbl As Data.DataRow()
             If Form1.CheckBox_GrupujParagon.Checked Then
@@ -436,9 +436,9 @@ Module Module_OPT1
             For Each rowx As Data.DataRow In tbl
                 licznik += 1
 
-                JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("(" & licznik & " z " & licznik_doknumentov_aktualny & " ) Generuję zapisy VAT dla kontrahenta: " & IIf(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(rowx("biz_name"), "").ToString.Trim = "", "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(rowx("biz_name"), "")), False)
+                JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("(" & licznik & " z " & licznik_dokumentow_aktualny & " ) Generuję zapisy VAT dla kontrahenta: " & IIf(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(rowx("biz_name"), "").ToString.Trim = "", "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(rowx("biz_name"), "")), False)
 
-                Form1.TSL_Status.Text = "(" & licznik & " z " & licznik_doknumentov_aktualny & " ) Generuję zapisy VAT dla kontrahenta: " & IIf(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(rowx("biz_name"), "").ToString.Trim = "", "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(rowx("biz_name"), ""))
+                Form1.TSL_Status.Text = "(" & licznik & " z " & licznik_dokumentow_aktualny & " ) Generuję zapisy VAT dla kontrahenta: " & IIf(JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(rowx("biz_name"), "").ToString.Trim = "", "Paragon", JK_Bibliotekax_4.Module_JK_Funkcje.JK_Null(rowx("biz_name"), ""))
 
                 System.Windows.Forms.Application.DoEvents()
                 ' A blank amount counts as 0, so one empty cell does not stop the monthly sum.
